@@ -26,7 +26,10 @@ nginx -c "$TMP/nginx.conf" &
 export SITE_URL=http://127.0.0.1:$WEB_PORT/FrmDailyFee.aspx
 for i in $(seq 60); do curl -sf -o /dev/null "$SITE_URL" && break; sleep 2; done
 if [ "${1:-}" = test ]; then
-    dotnet test tests -nologo
+    dotnet test tests -nologo | tee "$TMP/test.log" && status=0 || status=$?
+    # The closing line in the plain form: "N passed, N failed".
+    grep -o 'Failed: *[0-9]*, Passed: *[0-9]*' "$TMP/test.log" | awk '{print "tests: " $4 " passed, " $2+0 " failed"}'
+    exit $status
 else
     echo "Open $SITE_URL"
     wait

@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="UI.ObbeNor.Web.FrmDailyFee" %>
 <!DOCTYPE html>
 <html>
-<head><title>日支費</title></head>
+<head><meta charset="utf-8" /><title>日支費</title></head>
 <body>
     <form id="form1" runat="server">
         職級：<asp:DropDownList ID="DDLRankLevel" runat="server" AutoPostBack="True" />

@@ -97,7 +97,7 @@ Public Class FrmDailyFee
                 reVal = Val(Replace(MyWebTools.ObjCtrlTool.GetCtrlVal(row, "LBStay") & "", ",", ""))
                 reVal = reVal & "|" & Val(Replace(MyWebTools.ObjCtrlTool.GetCtrlVal(row, "LBMisce") & "", ",", ""))
                 ' The opener reads returnValue as lodging, then meals, split on "|".
-                Dim js As String = "<script  language=" & Chr(34) & "javascript" & Chr(34) & ">returnValue = '" & reVal & "';window.close();</script>"
+                Dim js As String = "<script  language=" & ControlChars.Quote & "javascript" & ControlChars.Quote & ">returnValue = '" & reVal & "';window.close();</script>"
                 Response.Write(js)
                 Response.End()
                 Exit For
